@@ -10,6 +10,8 @@ Partial Class EMR_PrintPreview
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim oFun As New GenFunction
+        ScriptManager.GetCurrent(Me).RegisterPostBackControl(btnXls)
+        ScriptManager.GetCurrent(Me).RegisterPostBackControl(btnWord)
         If Page.IsPostBack <> True Then
 
             Dim StrPrintType As String = Request.Item("Page").ToUpper

@@ -17,6 +17,7 @@ Namespace ASP
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class pf_printpreview_aspx
         Inherits Global.EMR_PrintPreview
+        Implements System.Web.SessionState.IRequiresSessionState
 
         ''' <summary>
         ''' These are shared by every instance in the application domain. They are filled on the

@@ -17,7 +17,7 @@ INSERT INTO PATIENT VALUES
     ('P1', 'john smith', '12 Main Street', 'Old Town', 'Springfield', 'State', 'M', '1980-05-10', 'john@example.com', '5550001'),
     ('P2', 'mary jones', '4 Lake Road', NULL, NULL, NULL, 'F', '1975-01-20', NULL, '5550002');
 
--- Answer PSI = value * 100 / 5.  Feedback 1: 100, 60, 80, 40 (total 70); feedback 2: 80, 40, 60, 80.
+-- Answer PSI = value * 100 / 5.  Feedback 1: 100, 60, 80, 40 (total 70); feedback 2: 80, 40, 40, 80.
 INSERT INTO PF_FEEDBACK VALUES
     (1, 1, 'P1', 'I', '2025-03-10', 'Very good stay'),
     (2, 1, 'P2', 'I', '2025-03-20', NULL),
@@ -28,7 +28,7 @@ INSERT INTO PF_FEEDBACK VALUES
 INSERT INTO PF_FEEDBACK_DETL VALUES
     (1, 1, 5, 'kind staff', 'thanked the staff'), (1, 2, 3, 'slow at night', 'night nurse added'),
     (1, 3, 4, NULL, NULL), (1, 4, 2, 'dusty', 'cleaned again'),
-    (2, 1, 4, NULL, NULL), (2, 2, 2, NULL, NULL), (2, 3, 3, NULL, NULL), (2, 4, 4, NULL, NULL),
+    (2, 1, 4, NULL, NULL), (2, 2, 2, NULL, NULL), (2, 3, 2, NULL, NULL), (2, 4, 4, NULL, NULL),
     (3, 1, 1, NULL, NULL), (3, 2, 1, NULL, NULL), (3, 3, 1, NULL, NULL), (3, 4, 1, NULL, NULL),
     (4, 1, 4, NULL, NULL), (4, 3, 2, NULL, NULL),
     (5, 6, 5, NULL, NULL),

@@ -26,14 +26,13 @@ install_all() {
 }
 
 start_all() {
-    local pgbin
-    pgbin=$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -1)
+    PGBIN=$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -1)
     mkdir -p "$RUN/nginx" "$ROOT/site/Uploads"
     if [ ! -d "$RUN/pg" ]; then
         install -d -o postgres "$RUN/pg"
-        runuser -u postgres -- "$pgbin/initdb" -D "$RUN/pg" -U postgres -A trust >/dev/null
+        runuser -u postgres -- "$PGBIN/initdb" -D "$RUN/pg" -U postgres -A trust >/dev/null
     fi
-    runuser -u postgres -- "$pgbin/pg_ctl" -D "$RUN/pg" -l "$RUN/pg/server.log" -w -s start \
+    runuser -u postgres -- "$PGBIN/pg_ctl" -D "$RUN/pg" -l "$RUN/pg/server.log" -w -s start \
         -o "-p $PGPORT -c listen_addresses=127.0.0.1 -k $RUN/pg"
     [ "${1:-}" = fresh ] && $PSQL -d postgres -c "DROP DATABASE IF EXISTS emr"
     if [ -z "$($PSQL -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname = 'emr'")" ]; then
@@ -80,7 +79,7 @@ CONF
 stop_all() {
     kill $(jobs -p) 2>/dev/null || true
     wait 2>/dev/null || true
-    runuser -u postgres -- "$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -1)/pg_ctl" -D "$RUN/pg" -s -m fast stop || true
+    runuser -u postgres -- "$PGBIN/pg_ctl" -D "$RUN/pg" -s -m fast stop || true
 }
 
 case "${1:-}" in

@@ -73,7 +73,7 @@ Partial Class EMR_PrintPreview
 
             Dim sGroupCondition As String = ""
 
-            Dim sGroupQuery As String = Request.Item("Group")
+            Dim sGroupQuery As String = SqlValue(Request.Item("Group"))
             If Request("Group") = "..All.." Then
                 sGroupCondition = "All"
                 sGroupQuery = ""
@@ -102,8 +102,8 @@ Partial Class EMR_PrintPreview
                 Dim i, j As Integer
                 i = 0
                 j = 0
-                sData = sData.Replace("[StartDate]", Server.HtmlEncode(Request("FromDate").ToString()))
-                sData = sData.Replace("[EndDate]", Server.HtmlEncode(Request("Todate").ToString()))
+                sData = sData.Replace("[StartDate]", Server.HtmlEncode(Request("FromDate")))
+                sData = sData.Replace("[EndDate]", Server.HtmlEncode(Request("Todate")))
                 sData = sData.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
                 sData = sData.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 If Request("TYPE") = "I" Then
@@ -264,12 +264,12 @@ Partial Class EMR_PrintPreview
                     Dim i As Integer
 
                     For i = 0 To sgrDt.Rows.Count - 1
-                        FgrData.Rows.Add(sgrDt.Rows(i)(0).ToString(), sgrDt.Rows(i)(1).ToString(), _dt.Compute("Avg(JAN)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"),
-                                          _dt.Compute("Avg(FEB)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(MAR)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(APR)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"),
-                                          _dt.Compute("Avg(MAY)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(JUN)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"),
-                                          _dt.Compute("Avg(JUL)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(AUG)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"),
-                                          _dt.Compute("Avg(SEP)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(OCT)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"),
-                                          _dt.Compute("Avg(NOV)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"), _dt.Compute("Avg(DEC)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"))
+                        FgrData.Rows.Add(sgrDt.Rows(i)(0).ToString(), sgrDt.Rows(i)(1).ToString(), _dt.Compute("Avg(JAN)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"),
+                                          _dt.Compute("Avg(FEB)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(MAR)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(APR)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"),
+                                          _dt.Compute("Avg(MAY)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(JUN)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"),
+                                          _dt.Compute("Avg(JUL)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(AUG)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"),
+                                          _dt.Compute("Avg(SEP)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(OCT)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"),
+                                          _dt.Compute("Avg(NOV)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"), _dt.Compute("Avg(DEC)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"))
                     Next
                     MainCaption = "<graph caption='PSI Charts' subcaption=''  xAxisName='Sub Groups' yAxisName='PSI' showNames='1' showValues='0' decimalPrecision='0' formatNumberScale='0'  " & graphdesign & " >"
 
@@ -289,7 +289,7 @@ Partial Class EMR_PrintPreview
 
                     MainCaption += "<categories >"
                     For Each r As DataRow In FgrData.Rows
-                        MainCaption += "<category Label='" & StrConv(r("SGC_DESC"), VbStrConv.UpperCase) & "'/>"
+                        MainCaption += "<category Label='" & Server.HtmlEncode(StrConv(r("SGC_DESC"), VbStrConv.UpperCase)) & "'/>"
                         Seccaption1 += "<set value='" & r("JAN") & "' /> "
                         Seccaption2 += "<set value='" & r("FEB") & "' /> "
                         Seccaption3 += "<set value='" & r("MAR") & "' /> "
@@ -363,7 +363,7 @@ Partial Class EMR_PrintPreview
                     Dim i As Integer
 
                     For i = 0 To sgrDt.Rows.Count - 1
-                        FgrData.Rows.Add(sgrDt.Rows(i)(0).ToString(), sgrDt.Rows(i)(1).ToString(), _dt.Compute("Avg(PSI)", "GRC_DESC='" & sgrDt.Rows(i)(0).ToString() & "' AND SGC_DESC='" & sgrDt.Rows(i)(1).ToString() & "'"))
+                        FgrData.Rows.Add(sgrDt.Rows(i)(0).ToString(), sgrDt.Rows(i)(1).ToString(), _dt.Compute("Avg(PSI)", "GRC_DESC='" & SqlValue(sgrDt.Rows(i)(0).ToString()) & "' AND SGC_DESC='" & SqlValue(sgrDt.Rows(i)(1).ToString()) & "'"))
                     Next
                     MainCaption = "<graph caption='PSI Charts' subcaption=''  xAxisName='Sub Groups' yAxisName='PSI' showNames='1' showValues='0' decimalPrecision='0' formatNumberScale='0'  " & graphdesign & " >"
 
@@ -372,7 +372,7 @@ Partial Class EMR_PrintPreview
 
                     MainCaption += "<categories >"
                     For Each r As DataRow In FgrData.Rows
-                        MainCaption += "<category Label='" & StrConv(r("SGC_DESC"), VbStrConv.UpperCase) & "'/>"
+                        MainCaption += "<category Label='" & Server.HtmlEncode(StrConv(r("SGC_DESC"), VbStrConv.UpperCase)) & "'/>"
                         Seccaption1 += "<set value='" & r("PSI") & "' /> "
                     Next
 
@@ -430,7 +430,7 @@ Partial Class EMR_PrintPreview
             oFun.HospitalInformation(sData, "")
 
             Dim sGroupCondition As String = ""
-            Dim sGroupQuery As String = Request.Item("Group")
+            Dim sGroupQuery As String = SqlValue(Request.Item("Group"))
             If Request("Group") = "..All.." Then
                 sGroupCondition = "All"
                 sGroupQuery = ""
@@ -776,12 +776,12 @@ Partial Class EMR_PrintPreview
                                 End If
                             End If
                             If Not Request.Item("TYPE") = "PrintOnly" Then
-                                sdtlData.AppendLine("<td class='TableData 'style='white-space:normal;width:20%;' title='" & StrConv(oDHCCodeMaster.Rows(j).Item("PFB_REMARKS").ToString(), VbStrConv.ProperCase) & "' ><article class='textellipse' style='width: 187px;white-space: normal; word-break: break-word;'>" & StrConv(oDHCCodeMaster.Rows(j).Item("PFB_REMARKS").ToString(), VbStrConv.ProperCase) & "</article></td>")
+                                sdtlData.AppendLine("<td class='TableData 'style='white-space:normal;width:20%;' title='" & Server.HtmlEncode(StrConv(oDHCCodeMaster.Rows(j).Item("PFB_REMARKS").ToString(), VbStrConv.ProperCase)) & "' ><article class='textellipse' style='width: 187px;white-space: normal; word-break: break-word;'>" & Server.HtmlEncode(StrConv(oDHCCodeMaster.Rows(j).Item("PFB_REMARKS").ToString(), VbStrConv.ProperCase)) & "</article></td>")
                             Else
                                 sdtlData.AppendLine("<td class='TableData'></td>")
                             End If
                             If Request.Item("TYPE") = "WithAction" Then
-                                sdtlData.AppendLine("<td class='TableData'style='white-space:normal;width:13%;' ><article>" & StrConv(oDHCCodeMaster.Rows(j).Item("PFB_ACTIONS").ToString(), VbStrConv.ProperCase) & "</article></td>")
+                                sdtlData.AppendLine("<td class='TableData'style='white-space:normal;width:13%;' ><article>" & Server.HtmlEncode(StrConv(oDHCCodeMaster.Rows(j).Item("PFB_ACTIONS").ToString(), VbStrConv.ProperCase)) & "</article></td>")
 
                             End If
 
@@ -794,13 +794,13 @@ Partial Class EMR_PrintPreview
                 Next
                 If Request.Item("TYPE") = "SaveAndPrint" Or Request.Item("TYPE") = "WithAction" Then
                     sdtlData.AppendLine("<div style='width:10%;float left'>Comments :</div><div style='width:40%;float:right;padding-top: 40px;'><label style='font-weight: bold;font-size: 22px;color: deepskyblue;float:right'>Total PSI : " & dt.Rows(0).Item("PSI").ToString() & " %</label></div>")
-                    sdtlData.AppendLine("<div style='width:50%;float right;white-space: pre-line;'><Article>" & dt.Rows(0).Item("FBC_COMMENT").ToString() & "</Article></div>")
+                    sdtlData.AppendLine("<div style='width:50%;float right;white-space: pre-line;'><Article>" & Server.HtmlEncode(dt.Rows(0).Item("FBC_COMMENT").ToString()) & "</Article></div>")
                     sdtlData.AppendLine("<br/><label style='font-weight: bold;font-size: 10px;float:right'> PSI : Patient Satisfaction Index</label>")
                 End If
 
                 sData = sData.Replace("[FeedBackDetails]", sdtlData.ToString())
 
-                If Not Request("PFB_SLNO").ToString = "" Then
+                If Not Request("PFB_SLNO") = "" Then
                     objHospitalSettings = objSettingsBLL.GetHospitalSettings()
                     If physicalPath = "" Then
                         FtpImagePath = objHospitalSettings.FtpImagePath

@@ -19,6 +19,7 @@ Public Class FeedbackFormTests
         Assert.DoesNotContain("Retired Question", text)
         Assert.DoesNotContain("Discharge Was Explained", text)
         Assert.DoesNotContain("checked", area)
+        Assert.Contains("Nurses Were Courteous", PrintArea(Blank.Replace("&PFB_SLNO=", "")))
     End Sub
 
     <Fact>
@@ -30,7 +31,10 @@ Public Class FeedbackFormTests
         Assert.Equal("Slow At Night", PlainText(cells(7)))
         Assert.Equal(8, cells.Length)
         Assert.Contains("Total PSI : 70 %", area)
-        Assert.Contains("<Article>Very good stay</Article>", area)
+        Assert.Contains("<Article>Very good stay, food &lt; expected</Article>", area)
+        ' The remark stands in its cell's title and text.
+        Assert.Equal("Doctor's Visit < 5 Min", PlainText(Row(area, "Doctor Explained The Treatment")(7)))
+        Assert.Contains("Doctor's Visit < 5 Min", Matches(area, "title='([^']*)'").Select(AddressOf Net.WebUtility.HtmlDecode))
     End Sub
 
     <Fact>
@@ -38,6 +42,7 @@ Public Class FeedbackFormTests
         Dim area As String = PrintArea(Answered & "WithAction")
         Assert.Contains(">Action</th>", area)
         Assert.Equal("Thanked The Staff", PlainText(Row(area, "Nurses Were Courteous")(8)))
+        Assert.Equal("Wait < 10 Min Promised", PlainText(Row(area, "Doctor Explained The Treatment")(8)))
         Assert.DoesNotContain(">Action</th>", PrintArea(Answered & "SaveAndPrint"))
     End Sub
 

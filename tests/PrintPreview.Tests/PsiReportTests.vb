@@ -22,8 +22,8 @@ Public Class PsiReportTests
     <Fact>
     Public Sub DepartmentGraphGivesEachSubGroupsPSI()
         Dim graph As String = PrintArea(March & "G")
-        Assert.Equal({"NURSING CARE", "DOCTOR VISIT", "ROOM"}, Matches(graph, "<category Label='([^']*)'"))
-        Assert.Equal({80.0, 60.0, 60.0}, Matches(graph, "<set value='([^']*)'").Select(Function(v) Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture))))
+        Assert.Equal({"NURSING CARE", "DOCTOR VISIT", "ROOM", "VISITOR'S LOUNGE"}, Matches(graph, "<category Label='([^']*)'").Select(AddressOf Net.WebUtility.HtmlDecode))
+        Assert.Equal({80.0, 60.0, 60.0, 80.0}, Matches(graph, "<set value='([^']*)'").Select(Function(v) Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture))))
         Assert.Contains("FusionCharts('MSColumn2D'", graph)
         Assert.DoesNotContain("Sub Group/Options", graph)
 
@@ -39,6 +39,7 @@ Public Class PsiReportTests
         Assert.Equal({"#", "Doctor Visit", "", "", "60", "", "", "40", "", "", "", "", "", ""}, RowText(area, "Doctor Visit"))
         Assert.Equal({"1", "Nurses Were Courteous", "_", "_", "90", "_", "_", "80", "_", "_", "_", "_", "_", "_"}, RowText(area, "Nurses Were Courteous"))
         Assert.Contains("<dataset seriesName='June'><set value='80", area)
+        Assert.Contains("VISITOR'S LOUNGE", Matches(area, "<category Label='([^']*)'").Select(AddressOf Net.WebUtility.HtmlDecode))
         Assert.DoesNotContain(PrintArea(Year & "G"), "Sub Group/Options")
     End Sub
 
@@ -49,6 +50,10 @@ Public Class PsiReportTests
             Assert.Contains("Group : Nursing", PlainText(area))
             Assert.Equal("Doctor Visit", RowText(area, "Doctor Visit")(1))
             Assert.DoesNotContain("Room", area)
+
+            area = PrintArea(report.Replace("Group=..All..", "Group=V%271") & "L")
+            Assert.Contains("Group : Visitors", PlainText(area))
+            Assert.Equal("Lounge Was Quiet", RowText(area, "Lounge Was Quiet")(1))
         Next
     End Sub
 
@@ -68,10 +73,12 @@ Public Class PsiReportTests
     End Sub
 
     <Fact>
-    Public Sub FromDateThatDoesNotParseCountsTodaysFeedbacks()
+    Public Sub FromDateThatIsMissingOrDoesNotParseCountsTodaysFeedbacks()
         Dim area As String = PrintArea(March.Replace("FromDate=01/03/2025&Todate=31/03/2025", "FromDate=1.3.2025&Todate=") & "L")
         Assert.Equal({"", "Nursing Care", "40"}, RowText(area, "Nursing Care"))
         Assert.Equal({"", "Doctor Visit", ""}, RowText(area, "Doctor Visit"))
+        area = PrintArea(March.Replace("FromDate=01/03/2025&Todate=31/03/2025&", "") & "L")
+        Assert.Equal({"", "Nursing Care", "40"}, RowText(area, "Nursing Care"))
     End Sub
 
     <Fact>

@@ -50,86 +50,70 @@ Namespace ASP
         ''' </summary>
         Protected Overrides ReadOnly Property SupportAutoEvents As Boolean
             Get
-                Dim result As Boolean = False
-                Return result
+                Return False
             End Get
         End Property
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control3() As System.Web.UI.HtmlControls.HtmlTitle
-            Dim result As System.Web.UI.HtmlControls.HtmlTitle
             Dim ctrl As System.Web.UI.HtmlControls.HtmlTitle = New System.Web.UI.HtmlControls.HtmlTitle()
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control4() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             ctrl.Href = "../CSS/bluestyle.css"
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "stylesheet")
             CType(ctrl, IAttributeAccessor).SetAttribute("type", "text/css")
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control5() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             ctrl.Href = "../CSS/StyleReport.css"
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "stylesheet")
             CType(ctrl, IAttributeAccessor).SetAttribute("type", "text/css")
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control6() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             ctrl.Href = "../css/EMRStyle.css"
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "stylesheet")
             CType(ctrl, IAttributeAccessor).SetAttribute("type", "text/css")
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control7() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "shortcut icon")
             ctrl.Href = "../img/favicon.ico"
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control8() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             ctrl.Href = "../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css"
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "stylesheet")
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control9() As System.Web.UI.HtmlControls.HtmlLink
-            Dim result As System.Web.UI.HtmlControls.HtmlLink
             Dim ctrl As System.Web.UI.HtmlControls.HtmlLink = New System.Web.UI.HtmlControls.HtmlLink()
             ctrl.Href = "../css/EMRPatientRecord.css"
             CType(ctrl, IAttributeAccessor).SetAttribute("rel", "stylesheet")
             CType(ctrl, IAttributeAccessor).SetAttribute("type", "text/css")
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control2() As System.Web.UI.HtmlControls.HtmlHead
-            Dim result As System.Web.UI.HtmlControls.HtmlHead
             Dim headControl As System.Web.UI.HtmlControls.HtmlHead = New System.Web.UI.HtmlControls.HtmlHead("head")
             Dim headTitle As System.Web.UI.HtmlControls.HtmlTitle = __BuildControl__control3()
             Dim link1, link2, link3, link4, link5, link6 As System.Web.UI.HtmlControls.HtmlLink
@@ -148,8 +132,7 @@ Namespace ASP
             link6 = __BuildControl__control9()
             parser.AddParsedSubObject(link6)
             headControl.SetRenderMethodDelegate(New RenderMethod(AddressOf __Render__control2))
-            result = headControl
-            Return result
+            Return headControl
         End Function
 
         Private Sub __Render__control2(__w As HtmlTextWriter, parameterContainer As Control)
@@ -236,10 +219,8 @@ Namespace ASP
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControl__control10() As ScriptManager
-            Dim result As ScriptManager
             Dim ctrl As ScriptManager = New ScriptManager()
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
@@ -250,33 +231,28 @@ Namespace ASP
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControldivLoadMessage() As UpdateProgress
-            Dim result As UpdateProgress
             Dim ctrl As UpdateProgress = New UpdateProgress()
             divLoadMessage = ctrl
             ' No AssociatedUpdatePanelID is set, so this progress message shows during any
             ' asynchronous postback on the page.
-            ctrl.ProgressTemplate = CType(New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf __BuildControl__control11)), ITemplate)
+            ctrl.ProgressTemplate = New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf __BuildControl__control11))
             ctrl.ID = "divLoadMessage"
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlspTitle() As System.Web.UI.HtmlControls.HtmlGenericControl
-            Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
             Dim ctrl As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("span")
             spTitle = ctrl
             ctrl.TemplateControl = Me
             ctrl.ID = "spTitle"
             Dim parser As IParserAccessor = ctrl
             parser.AddParsedSubObject(New LiteralControl("Print Preview"))
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlbtnXls() As ImageButton
-            Dim result As ImageButton
             Dim ctrl As ImageButton = New ImageButton()
             btnXls = ctrl
             ctrl.TemplateControl = Me
@@ -288,13 +264,11 @@ Namespace ASP
             ctrl.ImageUrl = "~/img/Icon_excel.jpg"
             ctrl.ToolTip = "Export To Excel"
             ctrl.AlternateText = "Excel Export"
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlbtnWord() As ImageButton
-            Dim result As ImageButton
             Dim ctrl As ImageButton = New ImageButton()
             btnWord = ctrl
             ctrl.TemplateControl = Me
@@ -305,13 +279,11 @@ Namespace ASP
             ctrl.ImageUrl = "~/img/word32.png"
             ctrl.ToolTip = "Export To Excel"
             ctrl.AlternateText = "Excel Export"
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlgrdList() As GridView
-            Dim result As GridView
             Dim ctrl As GridView = New GridView()
             grdList = ctrl
             ctrl.ApplyStyleSheetSkin(Me)
@@ -321,20 +293,16 @@ Namespace ASP
             ' elsewhere before binding.
             ctrl.AutoGenerateColumns = False
             ctrl.GridLines = GridLines.None
-            Dim grid As GridView = ctrl
             ' 100.0R is a Double, giving a width of 100 percent of the containing PrintAreaDiv.
-            Dim gridWidth As Unit = New Unit(100.0R, UnitType.Percentage)
-            grid.Width = gridWidth
+            ctrl.Width = New Unit(100.0R, UnitType.Percentage)
             ' An empty data source renders the EmptyDataTemplate or EmptyDataText centred. If
             ' neither is set, nothing is rendered.
             ctrl.EmptyDataRowStyle.HorizontalAlign = HorizontalAlign.Center
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlPrintAreaDiv() As System.Web.UI.HtmlControls.HtmlGenericControl
-            Dim result As System.Web.UI.HtmlControls.HtmlGenericControl
             Dim ctrl As System.Web.UI.HtmlControls.HtmlGenericControl = New System.Web.UI.HtmlControls.HtmlGenericControl("div")
             PrintAreaDiv = ctrl
             ctrl.TemplateControl = Me
@@ -346,8 +314,7 @@ Namespace ASP
             grid = __BuildControlgrdList()
             parser.AddParsedSubObject(grid)
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "        "))
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
@@ -375,20 +342,17 @@ Namespace ASP
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlUpdatePanel1() As UpdatePanel
-            Dim result As UpdatePanel
             Dim ctrl As UpdatePanel = New UpdatePanel()
             UpdatePanel1 = ctrl
             ' The title, export buttons and grid all live in the panel's template, so their fields
             ' are assigned only when the template is instantiated.
-            ctrl.ContentTemplate = CType(New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf __BuildControl__control12)), ITemplate)
+            ctrl.ContentTemplate = New CompiledTemplateBuilder(New BuildTemplateMethod(AddressOf __BuildControl__control12))
             ctrl.ID = "UpdatePanel1"
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Function __BuildControlfrmPrintPreview() As System.Web.UI.HtmlControls.HtmlForm
-            Dim result As System.Web.UI.HtmlControls.HtmlForm
             Dim ctrl As System.Web.UI.HtmlControls.HtmlForm = New System.Web.UI.HtmlControls.HtmlForm()
             frmPrintPreview = ctrl
             ctrl.ID = "frmPrintPreview"
@@ -408,8 +372,7 @@ Namespace ASP
             panel = __BuildControlUpdatePanel1()
             parser.AddParsedSubObject(panel)
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "    "))
-            result = ctrl
-            Return result
+            Return ctrl
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
@@ -449,8 +412,7 @@ Namespace ASP
         Public Overrides Function GetTypeHashCode() As Integer
             ' This fixed value identifies the page type for view state checks and must stay the
             ' same between requests.
-            Dim result As Integer = 128511415
-            Return result
+            Return 128511415
         End Function
 
         <System.Diagnostics.DebuggerNonUserCode()>
